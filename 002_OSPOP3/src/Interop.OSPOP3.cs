@@ -517,16 +517,13 @@ namespace OSPOP3
 		void StateChanged([In] [Out] ref StateConstants SESSION_STATE);
 	}
 	[ComVisible(false)]
-	[TypeLibType(TypeLibTypeFlags.FHidden)]
 	public delegate void __Session_ClosedEventHandler();
 	[ComVisible(false)]
-	[TypeLibType(TypeLibTypeFlags.FHidden)]
 	public delegate void __Session_ConnectedEventHandler();
 	/// <summary>
 	/// The delegate signature must mirror ErrorPOP3 exactly, including the ref string, or the event
 	/// sink cannot bind.
 	/// </summary>
-	[TypeLibType(TypeLibTypeFlags.FHidden)]
 	[ComVisible(false)]
 	public delegate void __Session_ErrorPOP3EventHandler([In] short Number, [In] [Out] [MarshalAs(UnmanagedType.BStr)] ref string Description);
 	/// <summary>
@@ -534,9 +531,59 @@ namespace OSPOP3
 	/// component.
 	/// </summary>
 	[ComVisible(false)]
-	[TypeLibType(TypeLibTypeFlags.FHidden)]
 	public delegate void __Session_StateChangedEventHandler([In] [Out] ref StateConstants SESSION_STATE);
-	[TypeLibType(TypeLibTypeFlags.FHidden)]
 	[ComVisible(false)]
 	public delegate void __Session_StatusChangedEventHandler([In] [MarshalAs(UnmanagedType.BStr)] string Status, [In] StatusTypeConstants StatusType);
+	public interface Session : Session___v0, __Session_Event
+	{
+	}
+	public interface Message : Message___v0
+	{
+	}
+	public interface Attachment : _Attachment
+	{
+		string AttachmentName { get; }
+
+		string ContentDisposition { get; }
+
+		string ContentTransferEncoding { get; }
+
+		string ContentType { get; }
+
+		string Filename { get; }
+
+		string Body { get; }
+	}
+	public interface Header : _Header
+	{
+		string Name { get; }
+
+		Collection Values { get; }
+	}
+	public interface Email
+	{
+		string Name { get; }
+
+		string Address { get; }
+	}
+	public interface MessageListEntry
+	{
+		int ID { get; }
+
+		int Size { get; }
+
+		string UIDL { get; }
+	}
+	public interface __Session_Event
+	{
+		event __Session_ConnectedEventHandler Connected;
+
+		event __Session_ClosedEventHandler Closed;
+
+		event __Session_ErrorPOP3EventHandler ErrorPOP3;
+
+		event __Session_StatusChangedEventHandler StatusChanged;
+
+		event __Session_StateChangedEventHandler StateChanged;
+	}
 }
