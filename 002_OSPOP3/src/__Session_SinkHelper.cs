@@ -89,7 +89,7 @@ namespace OSPOP3
     internal sealed partial class __Session_EventProvider : __Session_Event, IDisposable
     {
         /// <summary>
-        /// Taken from the wrapped COM object in the constructor and used by Init to look up the
+        /// Taken from the session object in the constructor and used by Init to look up the
         /// event connection point.
         /// </summary>
         private System.Runtime.InteropServices.UCOMIConnectionPointContainer m_ConnectionPointContainer;
@@ -190,11 +190,11 @@ namespace OSPOP3
                         {
                             this.m_aEventSinkHelpers.RemoveAt(num);
                             this.m_ConnectionPoint.Unadvise(complus_sinkHelper.m_dwCookie);
-                            // The connection point is released only when the last sink of any
-                            // event kind goes. The next add then runs Init again.
+                            // The connection point is dropped only when the last sink of any
+                            // event kind goes; it is the session itself, a managed object, so
+                            // there is no COM reference to release. The next add runs Init again.
                             if (count <= 1)
                             {
-                                System.Runtime.InteropServices.Marshal.ReleaseComObject(this.m_ConnectionPoint);
                                 this.m_ConnectionPoint = null;
                                 this.m_aEventSinkHelpers = null;
                             }
@@ -243,7 +243,7 @@ namespace OSPOP3
 
         /// <summary>
         /// Same rules as remove_StateChanged: the first equal delegate is removed, and the
-        /// connection point is released only with the last sink.
+        /// connection point is dropped only with the last sink.
         /// </summary>
         public void remove_StatusChanged(__Session_StatusChangedEventHandler h)
         {
@@ -265,7 +265,6 @@ namespace OSPOP3
                             this.m_ConnectionPoint.Unadvise(complus_sinkHelper.m_dwCookie);
                             if (count <= 1)
                             {
-                                System.Runtime.InteropServices.Marshal.ReleaseComObject(this.m_ConnectionPoint);
                                 this.m_ConnectionPoint = null;
                                 this.m_aEventSinkHelpers = null;
                             }
@@ -327,7 +326,6 @@ namespace OSPOP3
                             this.m_ConnectionPoint.Unadvise(complus_sinkHelper.m_dwCookie);
                             if (count <= 1)
                             {
-                                System.Runtime.InteropServices.Marshal.ReleaseComObject(this.m_ConnectionPoint);
                                 this.m_ConnectionPoint = null;
                                 this.m_aEventSinkHelpers = null;
                             }
@@ -389,7 +387,6 @@ namespace OSPOP3
                             this.m_ConnectionPoint.Unadvise(complus_sinkHelper.m_dwCookie);
                             if (count <= 1)
                             {
-                                System.Runtime.InteropServices.Marshal.ReleaseComObject(this.m_ConnectionPoint);
                                 this.m_ConnectionPoint = null;
                                 this.m_aEventSinkHelpers = null;
                             }
@@ -450,7 +447,6 @@ namespace OSPOP3
                             this.m_ConnectionPoint.Unadvise(complus_sinkHelper.m_dwCookie);
                             if (count <= 1)
                             {
-                                System.Runtime.InteropServices.Marshal.ReleaseComObject(this.m_ConnectionPoint);
                                 this.m_ConnectionPoint = null;
                                 this.m_aEventSinkHelpers = null;
                             }
@@ -471,7 +467,7 @@ namespace OSPOP3
         }
 
         /// <summary>
-        /// RCWthis must be the wrapper of the session object. The cast throws InvalidCastException
+        /// RCWthis must be the session object. The cast throws InvalidCastException
         /// if it does not implement the connection point container.
         /// </summary>
         public __Session_EventProvider(object RCWthis)
