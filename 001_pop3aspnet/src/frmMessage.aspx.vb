@@ -22,6 +22,10 @@ Public Class frmMessage
 
 #End Region
 
+    Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+        ParseMessage()
+    End Sub
+
     Public Sub ParseMessage()
         Dim lID As String = ""
 

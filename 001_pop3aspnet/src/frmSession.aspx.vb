@@ -46,6 +46,7 @@ Public Class frmSession
 
     Private Sub Page_Unload(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Unload
         Session.Item("oSession") = oSession
+        oSession = Nothing
     End Sub
 
     Private Sub cmdConnect_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdConnect.Click

@@ -1,0 +1,1 @@
+<%@ Application Inherits="pop3_aspnet.Global" %>
