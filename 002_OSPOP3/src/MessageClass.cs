@@ -19,7 +19,8 @@ namespace OSPOP3
         {
             All = all;
             UIDL = uidl;
-            MimeMessage message = MimeMessage.Load(new MemoryStream(SessionClass.Latin1.GetBytes(all)));
+            byte[] raw = SessionClass.Latin1.GetBytes(all);
+            MimeMessage message = MimeMessage.Load(new MemoryStream(raw));
             MailboxAddress from = message.From.Mailboxes.FirstOrDefault();
             Sender = new EmailClass(from);
             Recipients = Emails(message.To);
@@ -31,7 +32,7 @@ namespace OSPOP3
             ContentTransferEncoding = (message.Body.Headers[HeaderId.ContentTransferEncoding] ?? "").Trim();
             Headers = new VBA.Collection();
             var byName = new Dictionary<string, HeaderClass>(StringComparer.OrdinalIgnoreCase);
-            foreach (MimeKit.Header field in message.Headers)
+            foreach (MimeKit.Header field in HeaderList.Load(new MemoryStream(raw)))
             {
                 HeaderClass header;
                 if (!byName.TryGetValue(field.Field, out header))

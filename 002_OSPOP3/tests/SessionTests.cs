@@ -101,7 +101,8 @@ public class SessionTests : IDisposable
         Assert.Equal("Meet at the café.", message.Body.Trim());
         Header[] headers = Items<Header>(message.Headers);
         Assert.Equal(new[] { "first", "second" }, Items<string>(headers.Single(header => header.Name == "X-Tag").Values));
-        Assert.Equal(headers.Select(header => header.Name).Distinct(), headers.Select(header => header.Name));
+        Assert.Equal("From To Cc Subject Date Message-ID X-Tag MIME-Version Content-Type Content-Transfer-Encoding",
+            string.Join(" ", headers.Select(header => header.Name)));
         Assert.Contains("\r\n.and a line that starts with a dot.\r\n", session.GetMessage(1).All);
     }
 
