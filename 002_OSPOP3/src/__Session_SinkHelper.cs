@@ -174,9 +174,10 @@ namespace OSPOP3
             {
                 // count is read before RemoveAt, so count <= 1 below means the list has just
                 // become empty.
-                int count = this.m_aEventSinkHelpers.Count;
+                int count = this.m_aEventSinkHelpers == null ? 0 : this.m_aEventSinkHelpers.Count;
                 int num = 0;
-                // With no sinks listed the search is skipped and nothing changes.
+                // With no sinks listed, or no list at all (before the first add, after the last
+                // remove), the search is skipped and nothing changes.
                 if (num < count)
                 {
                     for (; ; )
@@ -250,7 +251,7 @@ namespace OSPOP3
             Monitor.Enter(this);
             try
             {
-                int count = this.m_aEventSinkHelpers.Count;
+                int count = this.m_aEventSinkHelpers == null ? 0 : this.m_aEventSinkHelpers.Count;
                 int num = 0;
                 if (num < count)
                 {
@@ -311,7 +312,7 @@ namespace OSPOP3
             Monitor.Enter(this);
             try
             {
-                int count = this.m_aEventSinkHelpers.Count;
+                int count = this.m_aEventSinkHelpers == null ? 0 : this.m_aEventSinkHelpers.Count;
                 int num = 0;
                 if (num < count)
                 {
@@ -372,7 +373,7 @@ namespace OSPOP3
             Monitor.Enter(this);
             try
             {
-                int count = this.m_aEventSinkHelpers.Count;
+                int count = this.m_aEventSinkHelpers == null ? 0 : this.m_aEventSinkHelpers.Count;
                 int num = 0;
                 if (num < count)
                 {
@@ -434,7 +435,7 @@ namespace OSPOP3
             Monitor.Enter(this);
             try
             {
-                int count = this.m_aEventSinkHelpers.Count;
+                int count = this.m_aEventSinkHelpers == null ? 0 : this.m_aEventSinkHelpers.Count;
                 int num = 0;
                 if (num < count)
                 {

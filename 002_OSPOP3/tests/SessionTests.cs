@@ -215,6 +215,20 @@ public class SessionTests : IDisposable
     }
 
     [Fact]
+    public void RemovingAHandlerWhenNoneIsAttachedDoesNothing()
+    {
+        Session fresh = new SessionClass();
+        fresh.StateChanged -= (ref StateConstants state) => { };
+        fresh.StatusChanged -= (status, type) => { };
+        fresh.ErrorPOP3 -= (short number, ref string description) => { };
+        fresh.Closed -= () => { };
+        __Session_ConnectedEventHandler handler = () => { };
+        fresh.Connected += handler;
+        fresh.Connected -= handler;
+        fresh.Connected -= handler;
+    }
+
+    [Fact]
     public void TimeoutBoundsEachRead()
     {
         var silent = new TcpListener(IPAddress.Loopback, 0);
