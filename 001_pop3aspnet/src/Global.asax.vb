@@ -37,6 +37,7 @@ Public Class [Global]
 
     Sub Session_End(ByVal sender As Object, ByVal e As EventArgs)
         ' Fires when the session ends
+        CType(Session.Item("oSession"), OSPOP3.Session).ClosePOP3()
         Session.Item("oSession") = Nothing
 
     End Sub
