@@ -33,7 +33,9 @@ Public Class frmDeleteMessage
 
         'validate IDs
         If lID <> "" Then
-            Session.Item("oSession").DeleteMessage(Mid(lID, 4))
+            If Not Session.Item("oSession").DeleteMessage(Mid(lID, 4)) Then
+                Response.Write("The message could not be deleted.")
+            End If
         End If
 
     End Sub
