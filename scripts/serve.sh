@@ -1,7 +1,7 @@
 #!/bin/sh
-# Serves the built web application (001_pop3aspnet/src) at http://127.0.0.1:PORT/ (8080 unless
+# Serves the built web application (pop3_aspnet/src) at http://127.0.0.1:PORT/ (8080 unless
 # given) with fastcgi-mono-server4 behind nginx, until Ctrl-C or a signal stops both.
-ROOT=$(cd "$(dirname "$0")/../001_pop3aspnet/src" && pwd)
+ROOT=$(cd "$(dirname "$0")/../pop3_aspnet/src" && pwd)
 PORT=${1:-8080}
 RUN=/tmp/pop3aspnet-web-$PORT
 mkdir -p $RUN
