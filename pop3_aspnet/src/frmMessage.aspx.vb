@@ -14,7 +14,7 @@ Public Class frmMessage
     'Do not delete or move it.
     Private designerPlaceholderDeclaration As System.Object
 
-    Private Sub Page_Init(ByVal sender As System.Object, ByVal oEmail As System.EventArgs) Handles MyBase.Init
+    Private Sub Page_Init(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Init
         'CODEGEN: This method call is required by the Web Form Designer
         'Do not modify it using the code editor.
         InitializeComponent()
@@ -76,7 +76,7 @@ Public Class frmMessage
         Response.Write("<div class=div1>subject</div>")
         Response.Write("<div class=div2>" & Server.HtmlEncode(oMessage.Subject) & "</div>")
         Response.Write("<div class=div1>date</div>")
-        Response.Write("<div class=div2>" & Server.HtmlEncode(CStr(oMessage.DateSent)) & "</div>")
+        Response.Write("<div class=div2>" & Server.HtmlEncode(oMessage.DateSent) & "</div>")
         Response.Write("<div class=div1>Content-Type</div>")
         Response.Write("<div class=div2>" & Server.HtmlEncode(oMessage.ContentType) & "</div>")
         Response.Write("<div class=div1>Charset</div>")

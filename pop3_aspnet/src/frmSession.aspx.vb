@@ -101,7 +101,7 @@ Public Class frmSession
 
     Private Sub oSession_ErrorPOP3(ByVal Number As Short, ByRef Description As String) Handles oSession.ErrorPOP3
         'oh no!
-        If Int(CInt(oSession.State)) <= Int(4) Then
+        If oSession.State <= StateConstants.popConnected Then
             cmdConnect.Text = "Connect"
             cmdConnect.Enabled = True
         End If
@@ -112,13 +112,13 @@ Public Class frmSession
 
 
         Select Case StatusType
-            Case 1
+            Case StatusTypeConstants.stPOP3Request
                 strOut = "< "
-            Case 2
+            Case StatusTypeConstants.stPOP3Response
                 strOut = "> "
-            Case 8
+            Case StatusTypeConstants.stError
                 strOut = "! "
-            Case 4
+            Case StatusTypeConstants.stState
                 strOut = "# "
             Case Else
                 strOut = "? "
@@ -135,8 +135,6 @@ Public Class frmSession
         txtNumber.Text = oSession.MessageCount
 
         'get the list of messages
-        Dim colMessages As Collection = New Collection
-
         Do While lvwMessages.Rows.Count > 2
             lvwMessages.Rows.RemoveAt(lvwMessages.Rows.Count - 2)
 
