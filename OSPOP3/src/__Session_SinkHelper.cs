@@ -42,46 +42,41 @@ namespace OSPOP3
         }
 
         /// <summary>
-        /// Called by the component. Because a is passed by ref, a value the handler assigns to it
-        /// goes back to the component.
+        /// Called by the component. Because SESSION_STATE is passed by ref, a value the handler
+        /// assigns to it goes back to the component.
         /// </summary>
-        public void StateChanged(ref StateConstants a)
+        public void StateChanged(ref StateConstants SESSION_STATE)
         {
             if (m_StateChangedDelegate != null)
-                m_StateChangedDelegate(ref a);
-            return;
+                m_StateChangedDelegate(ref SESSION_STATE);
         }
 
-        public void StatusChanged(string a, StatusTypeConstants b)
+        public void StatusChanged(string Status, StatusTypeConstants StatusType)
         {
             if (m_StatusChangedDelegate != null)
-                m_StatusChangedDelegate(a, b);
-            return;
+                m_StatusChangedDelegate(Status, StatusType);
         }
 
         /// <summary>
-        /// The handler may replace b, and the new string returns to the component through the ref
-        /// parameter.
+        /// The handler may replace Description, and the new string returns to the component
+        /// through the ref parameter.
         /// </summary>
-        public void ErrorPOP3(short a, ref string b)
+        public void ErrorPOP3(short Number, ref string Description)
         {
             if (m_ErrorPOP3Delegate != null)
-                m_ErrorPOP3Delegate(a, ref b);
-            return;
+                m_ErrorPOP3Delegate(Number, ref Description);
         }
 
         public void Closed()
         {
             if (m_ClosedDelegate != null)
                 m_ClosedDelegate();
-            return;
         }
 
         public void Connected()
         {
             if (m_ConnectedDelegate != null)
                 m_ConnectedDelegate();
-            return;
         }
 
     }
@@ -112,30 +107,10 @@ namespace OSPOP3
         /// </summary>
         private void Init()
         {
-            System.Runtime.InteropServices.UCOMIConnectionPoint pConnectionPoint = null;
-            Guid riid = new Guid(new byte[]
-            {
-                42,
-                168,
-                231,
-                100,
-                207,
-                64,
-                192,
-                75,
-                153,
-                68,
-                229,
-                185,
-                54,
-                134,
-                35,
-                203
-            });
+            Guid riid = typeof(__Session).GUID;
             // Which events reach the sinks depends on this IID, so it has to stay equal to the
             // source interface the component fires.
-            this.m_ConnectionPointContainer.FindConnectionPoint(ref riid, out pConnectionPoint);
-            this.m_ConnectionPoint = pConnectionPoint;
+            this.m_ConnectionPointContainer.FindConnectionPoint(ref riid, out this.m_ConnectionPoint);
             this.m_aEventSinkHelpers = new System.Collections.ArrayList();
         }
 
@@ -153,11 +128,9 @@ namespace OSPOP3
                 // Each handler gets a new sink and its own Advise, so adding the same handler
                 // twice makes two subscriptions and it is called twice per event.
                 __Session_SinkHelper complus_sinkHelper = new __Session_SinkHelper();
-                int num;
-                this.m_ConnectionPoint.Advise(complus_sinkHelper, out num);
+                this.m_ConnectionPoint.Advise(complus_sinkHelper, out complus_sinkHelper.m_dwCookie);
                 // From Advise onward the sink can already receive events, and it ignores them
                 // until the delegate below is set.
-                complus_sinkHelper.m_dwCookie = num;
                 complus_sinkHelper.m_StateChangedDelegate = h;
                 this.m_aEventSinkHelpers.Add(complus_sinkHelper);
             }
@@ -187,7 +160,7 @@ namespace OSPOP3
                         // Matches by delegate equality, that is the same target and method. Only
                         // the first match is removed, so a handler added twice needs two removes.
                         if (complus_sinkHelper.m_StateChangedDelegate != null &&
-                            ((complus_sinkHelper.m_StateChangedDelegate.Equals(h) ? 1 : 0) != 0))
+                            complus_sinkHelper.m_StateChangedDelegate.Equals(h))
                         {
                             this.m_aEventSinkHelpers.RemoveAt(num);
                             this.m_ConnectionPoint.Unadvise(complus_sinkHelper.m_dwCookie);
@@ -230,9 +203,7 @@ namespace OSPOP3
                     this.Init();
                 }
                 __Session_SinkHelper complus_sinkHelper = new __Session_SinkHelper();
-                int num;
-                this.m_ConnectionPoint.Advise(complus_sinkHelper, out num);
-                complus_sinkHelper.m_dwCookie = num;
+                this.m_ConnectionPoint.Advise(complus_sinkHelper, out complus_sinkHelper.m_dwCookie);
                 complus_sinkHelper.m_StatusChangedDelegate = h;
                 this.m_aEventSinkHelpers.Add(complus_sinkHelper);
             }
@@ -260,7 +231,7 @@ namespace OSPOP3
                         __Session_SinkHelper complus_sinkHelper =
                             (__Session_SinkHelper)this.m_aEventSinkHelpers[num];
                         if (complus_sinkHelper.m_StatusChangedDelegate != null &&
-                            ((complus_sinkHelper.m_StatusChangedDelegate.Equals(h) ? 1 : 0) != 0))
+                            complus_sinkHelper.m_StatusChangedDelegate.Equals(h))
                         {
                             this.m_aEventSinkHelpers.RemoveAt(num);
                             this.m_ConnectionPoint.Unadvise(complus_sinkHelper.m_dwCookie);
@@ -295,9 +266,7 @@ namespace OSPOP3
                     this.Init();
                 }
                 __Session_SinkHelper complus_sinkHelper = new __Session_SinkHelper();
-                int num;
-                this.m_ConnectionPoint.Advise(complus_sinkHelper, out num);
-                complus_sinkHelper.m_dwCookie = num;
+                this.m_ConnectionPoint.Advise(complus_sinkHelper, out complus_sinkHelper.m_dwCookie);
                 complus_sinkHelper.m_ErrorPOP3Delegate = h;
                 this.m_aEventSinkHelpers.Add(complus_sinkHelper);
             }
@@ -321,7 +290,7 @@ namespace OSPOP3
                         __Session_SinkHelper complus_sinkHelper =
                             (__Session_SinkHelper)this.m_aEventSinkHelpers[num];
                         if (complus_sinkHelper.m_ErrorPOP3Delegate != null &&
-                            ((complus_sinkHelper.m_ErrorPOP3Delegate.Equals(h) ? 1 : 0) != 0))
+                            complus_sinkHelper.m_ErrorPOP3Delegate.Equals(h))
                         {
                             this.m_aEventSinkHelpers.RemoveAt(num);
                             this.m_ConnectionPoint.Unadvise(complus_sinkHelper.m_dwCookie);
@@ -356,9 +325,7 @@ namespace OSPOP3
                     this.Init();
                 }
                 __Session_SinkHelper complus_sinkHelper = new __Session_SinkHelper();
-                int num;
-                this.m_ConnectionPoint.Advise(complus_sinkHelper, out num);
-                complus_sinkHelper.m_dwCookie = num;
+                this.m_ConnectionPoint.Advise(complus_sinkHelper, out complus_sinkHelper.m_dwCookie);
                 complus_sinkHelper.m_ClosedDelegate = h;
                 this.m_aEventSinkHelpers.Add(complus_sinkHelper);
             }
@@ -382,7 +349,7 @@ namespace OSPOP3
                         __Session_SinkHelper complus_sinkHelper =
                             (__Session_SinkHelper)this.m_aEventSinkHelpers[num];
                         if (complus_sinkHelper.m_ClosedDelegate != null &&
-                            ((complus_sinkHelper.m_ClosedDelegate.Equals(h) ? 1 : 0) != 0))
+                            complus_sinkHelper.m_ClosedDelegate.Equals(h))
                         {
                             this.m_aEventSinkHelpers.RemoveAt(num);
                             this.m_ConnectionPoint.Unadvise(complus_sinkHelper.m_dwCookie);
@@ -416,11 +383,8 @@ namespace OSPOP3
                 {
                     this.Init();
                 }
-                __Session_SinkHelper complus_sinkHelper;
-                complus_sinkHelper = new __Session_SinkHelper();
-                int num;
-                this.m_ConnectionPoint.Advise(complus_sinkHelper, out num);
-                complus_sinkHelper.m_dwCookie = num;
+                __Session_SinkHelper complus_sinkHelper = new __Session_SinkHelper();
+                this.m_ConnectionPoint.Advise(complus_sinkHelper, out complus_sinkHelper.m_dwCookie);
                 complus_sinkHelper.m_ConnectedDelegate = h;
                 this.m_aEventSinkHelpers.Add(complus_sinkHelper);
             }
@@ -442,7 +406,7 @@ namespace OSPOP3
                     for (; ; )
                     {
                         __Session_SinkHelper complus_sinkHelper = (__Session_SinkHelper)this.m_aEventSinkHelpers[num];
-                        if (complus_sinkHelper.m_ConnectedDelegate != null && ((complus_sinkHelper.m_ConnectedDelegate.Equals(h) ? 1 : 0) != 0))
+                        if (complus_sinkHelper.m_ConnectedDelegate != null && complus_sinkHelper.m_ConnectedDelegate.Equals(h))
                         {
                             this.m_aEventSinkHelpers.RemoveAt(num);
                             this.m_ConnectionPoint.Unadvise(complus_sinkHelper.m_dwCookie);
